@@ -1,0 +1,38 @@
+Module funkcijos
+    Public Function txt_arr(ByVal t As String, ByVal sk As String) As Array
+        Dim m As String
+
+        Dim p As Integer, k As Integer
+        Dim sarr() As String = {}
+
+        p = InStr(1, t, sk, vbTextCompare)
+
+        Do While p <> 0
+            ReDim Preserve sarr(UBound(sarr) + 1)
+
+            m = Left(t, p - 1)
+            sarr(UBound(sarr)) = m
+            t = Right(t, Len(t) - p + 1 - Len(sk))
+            p = InStr(1, t, sk, vbTextCompare)
+        Loop
+
+        ReDim Preserve sarr(UBound(sarr) + 1)
+        sarr(UBound(sarr)) = t
+
+        Return sarr
+    End Function
+
+    Public Function gsi16_format(ByVal s As String) As String
+        Dim s1 As String
+        ''************   papildomi nuliai suformuojami 16 skaiciu ilgio formata GSI16  
+        Dim nuliai As String = ""
+        Dim u As Integer = Len(s)
+        If u < 16 Then
+            For m As Integer = 1 To 16 - u
+                nuliai = nuliai + "0"
+            Next
+        End If
+        s1 = nuliai + s
+        Return s1
+    End Function
+End Module
