@@ -22,7 +22,7 @@ Public Class myCommands
     Public Shared programKey As String = "SampleVendor\CoordinateExtractor2"
     Public Shared sAppName As String = "CoordinateExtractor2"
     Public Shared kompoID As String = ""
-    Public Sub Initialize() Implements Autodesk.AutoCAD.Runtime.IExtensionApplication.Initialize
+    Public Shared Sub ReadSettings()
         mast = My.Settings.Scale             'ziurim nustatymu faile (arba ateityje db), jei null veliau gali keist
         SluoksnioVardas = My.Settings.LayerName
         BlokoVardas = My.Settings.BlockName
@@ -47,6 +47,10 @@ Public Class myCommands
         ' The order list, for example "ID,X,Y,Z", sets the column order in both the text file and
         ' the drawn table.
         tblorder = funkcijos.txt_arr(TblFColumsOrder, ",")
+    End Sub
+
+    Public Sub Initialize() Implements Autodesk.AutoCAD.Runtime.IExtensionApplication.Initialize
+        ReadSettings()
         '############################ tikrinimas ar veikia programa ##################################
         Dim gFound As Boolean = False
         Dim notice As New Pranesimas

@@ -40,7 +40,7 @@ Public Class myCommands
     ''' </summary>
     Public Shared kompoID As String = ""    'changes when real licence needs creating
 
-    Public Sub Initialize() Implements IExtensionApplication.Initialize
+    Public Shared Sub ReadSettings()
         '   let's read global variables...
         mast = My.Settings.Scale
         SluoksnioVardas = My.Settings.LayerName
@@ -68,6 +68,10 @@ Public Class myCommands
         ' X, Y and Z leave their column empty. The table code writes at most four columns per
         ' block.
         tblorder = txt_arr(TblFColumsOrder, ",")
+    End Sub
+
+    Public Sub Initialize() Implements IExtensionApplication.Initialize
+        ReadSettings()
 
         '--------LICENCE--------
         Dim found As Boolean = False    '20180920
