@@ -68,7 +68,7 @@ Public Class myCommands
                 Dim subKeys() As String
                 subKeys = regApp.GetSubKeyNames()
                 For i = 0 To subKeys.Length - 1
-                    If (subKeys(i).Equals(sAppName)) Then
+                    If (subKeys(i).Equals(sAppName, StringComparison.OrdinalIgnoreCase)) Then
                         gFound = True
                         SubKey2 = regApp.OpenSubKey(sAppName, True)
                         Try

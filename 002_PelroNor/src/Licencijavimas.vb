@@ -159,7 +159,7 @@ Module Licencijavimas
                 Dim regForKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software", True).OpenSubKey(myCommands.programKey)
                 Dim s() As String = regForKey.GetSubKeyNames()
                 For Each subkey As String In s
-                    If subkey.Equals(myCommands.sAppName) Then
+                    If subkey.Equals(myCommands.sAppName, StringComparison.OrdinalIgnoreCase) Then
                         regForKey.OpenSubKey(myCommands.sAppName, True).SetValue("P3", lKey, Microsoft.Win32.RegistryValueKind.String)
                         isActivated = True
                         myCommands.ProgramActive = True
