@@ -97,7 +97,7 @@ Public Class myCommands
                 subKey = optKey.OpenSubKey(programKey)
                 Dim subkeyName() As String = subKey.GetSubKeyNames()
                 For i = 0 To subkeyName.Length - 1
-                    If (subkeyName(i).Equals(sAppName)) Then    'searching for key value 20180920
+                    If (subkeyName(i).Equals(sAppName, StringComparison.OrdinalIgnoreCase)) Then    'searching for key value 20180920
                         found = True
                         Dim appKey As RegistryKey = subKey.OpenSubKey(sAppName, True)
                         Try 'security error trapping, if registry has been edited, program stops working
@@ -543,14 +543,16 @@ Public Sub CPout()
                             conrOpt3.AllowNone = True
                             Dim TblStPoint As PromptPointResult = ed.GetPoint(conrOpt3)
                             If TblStPoint.Status = PromptStatus.OK Then
-                                ' numOpt is reused from the digits prompt. The default of pcount
-                                ' puts all points in one block of four columns.
+                                ' numOpt is reused from the digits prompt, so AllowZero is still
+                                ' True. The default of pcount puts all points in one block of four
+                                ' columns, and so does a 0, which falls back to one row per point.
                                 numOpt.DefaultValue = pcount
                                 numOpt.AllowNone = False
                                 numOpt.AllowNegative = False
                                 numOpt.Message = vbLf + "Number of rows in the table"
                                 Dim ctEiluciuSk As PromptIntegerResult = doc.Editor.GetInteger(numOpt)
                                 Dim rowCount As Integer = ctEiluciuSk.Value
+                                If rowCount < 1 Then rowCount = pcount
 
                                 ' ----table creation----
                                 Dim curSpace As BlockTableRecord = tr.GetObject(db.CurrentSpaceId, OpenMode.ForWrite)
