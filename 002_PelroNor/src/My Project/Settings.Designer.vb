@@ -16,6 +16,14 @@ Namespace My
             End Get
         End Property
 
+        ' Each value is set before it is saved, defaults included: Mono writes a value still at its
+        ' default as an empty one, which the next load cannot read.
+        Private Sub MySettings_SettingsSaving(sender As Object, e As Global.System.ComponentModel.CancelEventArgs) Handles Me.SettingsSaving
+            For Each p As Global.System.Configuration.SettingsProperty In Properties
+                Me(p.Name) = Me(p.Name)
+            Next
+        End Sub
+
         <Global.System.Configuration.UserScopedSettingAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("1")>
         Public Property Scale() As Single
