@@ -33,6 +33,8 @@ Public Class CadSession
             End Sub
         watcher.Start()
         Try
+            ' A new process reads the settings that the last one saved.
+            Settings().Reload()
             CadStandIn.Host.Run(GetType(myCommands).Assembly.Location, New ScriptReader(lines, out, text), out)
         Finally
             watcher.Dispose()
@@ -56,7 +58,7 @@ Public Class CadSession
         myCommands.ProgramActive = True
     End Sub
 
-    ''' <summary>The saved settings read again, as the next process reads them.</summary>
+    ''' <summary>The plug-in's My.Settings.</summary>
     Public Shared Function Settings() As ApplicationSettingsBase
         Return GetType(myCommands).Assembly.GetType("PelroNor.My.MySettings").GetProperty("Default").GetValue(Nothing)
     End Function

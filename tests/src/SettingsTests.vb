@@ -15,8 +15,7 @@ Public Class SettingsTests
                 CadSession.Accept(f)
             End Sub)
         Assert.Equal({"1 PTS MK 0,0,0 2,2,2"}, s.Markers())
-        ' The next process reads what Terminate saved.
-        CadSession.Settings().Reload()
+        ' The next start reads what Terminate saved.
         s = New CadSession({"DRAVIRIO-COORDEX2_SETT", "DRAVIRIO-COORDEX2_POINT", "2", "5,5", "ESC", "LIST", "QUIT"},
             Sub(f)
                 shown.Add(CadSession.Field(f, "LayerNameBox").Text)
@@ -25,5 +24,22 @@ Public Class SettingsTests
             End Sub)
         Assert.Equal({"KT", "PTS"}, shown)
         Assert.Equal({"2 PTS MK 5,5,0 2,2,2"}, s.Markers())
+    End Sub
+
+    ''' <summary>Two starts of the stand-in program: the second reads the settings the first saved.</summary>
+    <Fact>
+    Public Sub NextProcessReadsWhatTerminateSaved()
+        CadSession.NewMachine()
+        For Each start In {1, 2}
+            Dim info As New ProcessStartInfo("mono", $"""{GetType(CadStandIn.Host).Assembly.Location}"" ""{GetType(myCommands).Assembly.Location}""") With {
+                .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+            Using host = Process.Start(info)
+                host.StandardInput.Write("DRAVIRIO-COORDEX2_POINT" & vbLf & vbLf & "1,1" & vbLf & vbLf & "LIST" & vbLf & "QUIT" & vbLf)
+                host.StandardInput.Close()
+                Dim output = host.StandardOutput.ReadToEndAsync()
+                If Not host.WaitForExit(60000) Then host.Kill()
+                Assert.Contains("layer=KT block=KT position=1,1,0 scale=1,1,1" & vbLf & "  NR=1", output.Result.Replace(vbCr, ""))
+            End Using
+        Next
     End Sub
 End Class
