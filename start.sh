@@ -9,7 +9,7 @@ case "${1:-}" in
   002) host=stubs/brx/bin/Debug/net48/BrxStandIn.exe; programKey=JonasPetraitis/CoordinateExtractor2 ;;
   *) echo "usage: $0 001|002" >&2; exit 2 ;;
 esac
-dotnet build -nologo -v q "$1_PelroNor/src/PelroNor.vbproj" >&2
+dotnet build -nologo -v q -clp:ErrorsOnly "$1_PelroNor/src/PelroNor.vbproj" >&2
 # The install step: the key HKCU\Software\<programKey>, with no value in it. Mono keeps HKCU under
 # ~/.mono/registry, one folder a key, in lower case.
 mkdir -p "$HOME/.mono/registry/CurrentUser/software/${programKey,,}"

@@ -5,16 +5,24 @@
 Public Class DataSet1
     Inherits DataSet
 
-    Public Class CP_NumericDataTable
+    Public MustInherit Class CP_DataTable
         Inherits DataTable
 
-        Public Sub New()
-            MyBase.New("CP_Numeric")
+        Protected Sub New(ByVal name As String, ByVal nrType As Type)
+            MyBase.New(name)
             Columns.Add("ID", GetType(Integer)).AutoIncrement = True
-            Columns.Add("NR", GetType(Integer))
+            Columns.Add("NR", nrType)
             Columns.Add("X", GetType(Double))
             Columns.Add("Y", GetType(Double))
             Columns.Add("Z", GetType(Double))
+        End Sub
+    End Class
+
+    Public Class CP_NumericDataTable
+        Inherits CP_DataTable
+
+        Public Sub New()
+            MyBase.New("CP_Numeric", GetType(Integer))
         End Sub
 
         Public Function NewCP_NumericRow() As CP_NumericRow
@@ -31,15 +39,10 @@ Public Class DataSet1
     End Class
 
     Public Class CP_StringDataTable
-        Inherits DataTable
+        Inherits CP_DataTable
 
         Public Sub New()
-            MyBase.New("CP_String")
-            Columns.Add("ID", GetType(Integer)).AutoIncrement = True
-            Columns.Add("NR", GetType(String))
-            Columns.Add("X", GetType(Double))
-            Columns.Add("Y", GetType(Double))
-            Columns.Add("Z", GetType(Double))
+            MyBase.New("CP_String", GetType(String))
         End Sub
 
         Public Function NewCP_StringRow() As CP_StringRow
@@ -55,21 +58,12 @@ Public Class DataSet1
         End Function
     End Class
 
-    Public Class CP_NumericRow
+    Public MustInherit Class CP_Row
         Inherits DataRow
 
-        Friend Sub New(ByVal builder As DataRowBuilder)
+        Protected Sub New(ByVal builder As DataRowBuilder)
             MyBase.New(builder)
         End Sub
-
-        Public Property NR() As Integer
-            Get
-                Return CInt(Me("NR"))
-            End Get
-            Set(ByVal value As Integer)
-                Me("NR") = value
-            End Set
-        End Property
 
         Public Property X() As Double
             Get
@@ -99,8 +93,25 @@ Public Class DataSet1
         End Property
     End Class
 
+    Public Class CP_NumericRow
+        Inherits CP_Row
+
+        Friend Sub New(ByVal builder As DataRowBuilder)
+            MyBase.New(builder)
+        End Sub
+
+        Public Property NR() As Integer
+            Get
+                Return CInt(Me("NR"))
+            End Get
+            Set(ByVal value As Integer)
+                Me("NR") = value
+            End Set
+        End Property
+    End Class
+
     Public Class CP_StringRow
-        Inherits DataRow
+        Inherits CP_Row
 
         Friend Sub New(ByVal builder As DataRowBuilder)
             MyBase.New(builder)
@@ -112,33 +123,6 @@ Public Class DataSet1
             End Get
             Set(ByVal value As String)
                 Me("NR") = value
-            End Set
-        End Property
-
-        Public Property X() As Double
-            Get
-                Return CDbl(Me("X"))
-            End Get
-            Set(ByVal value As Double)
-                Me("X") = value
-            End Set
-        End Property
-
-        Public Property Y() As Double
-            Get
-                Return CDbl(Me("Y"))
-            End Get
-            Set(ByVal value As Double)
-                Me("Y") = value
-            End Set
-        End Property
-
-        Public Property Z() As Double
-            Get
-                Return CDbl(Me("Z"))
-            End Get
-            Set(ByVal value As Double)
-                Me("Z") = value
             End Set
         End Property
     End Class
