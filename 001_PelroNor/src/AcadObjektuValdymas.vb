@@ -319,8 +319,9 @@ Module AcadObjektuValdymas
                         acBlkRef = acTrans.GetObject(sse.ObjectId, OpenMode.ForRead)
                         If Not IsDBNull(acBlkRef) Then
                             ' if is block attribute 
-                            acAttRef = acTrans.GetObject(blkrefattr(acBlkRef.ObjectId, atrtag), OpenMode.ForRead)
-                            If Not IsNothing(acAttRef) And acAttRef.TextString = atrvalue Then
+                            Dim atrId As ObjectId = blkrefattr(acBlkRef.ObjectId, atrtag)
+                            acAttRef = If(atrId.IsNull, Nothing, acTrans.GetObject(atrId, OpenMode.ForRead))
+                            If Not IsNothing(acAttRef) AndAlso acAttRef.TextString = atrvalue Then
                                 ' block found
                                 oid = acBlkRef.ObjectId
                             End If
@@ -404,7 +405,8 @@ Module AcadObjektuValdymas
                             acBlkRef = accTrans.GetObject(sse.ObjectId, OpenMode.ForRead)
                             If Not IsDBNull(acBlkRef) Then
                                 ' if is block attribute 
-                                acAttRef = accTrans.GetObject(blkrefattr(acBlkRef.ObjectId, atrtag), OpenMode.ForRead)
+                                Dim atrId As ObjectId = blkrefattr(acBlkRef.ObjectId, atrtag)
+                                acAttRef = If(atrId.IsNull, Nothing, accTrans.GetObject(atrId, OpenMode.ForRead))
                                 If Not IsNothing(acAttRef) Then
                                     ' block found
                                     ReDim Preserve retarr(UBound(retarr) + 1)
@@ -426,9 +428,8 @@ Module AcadObjektuValdymas
     End Function
 
     ''' <summary>
-    ''' Returns the id of the first attribute whose Tag equals vardas. If none matches, the loop
-    ''' ends on the last attribute and that id is returned. A reference with no attributes gives a
-    ''' null ObjectId.
+    ''' Returns the id of the first attribute whose Tag equals vardas. If none matches, or the
+    ''' reference has no attributes, it returns a null ObjectId.
     ''' </summary>
     Public Function blkrefattr(ByVal oid As ObjectId, ByVal vardas As String) As ObjectId
         ' gražina atributo kreipinį iš pateikto ObjeduID
@@ -441,16 +442,18 @@ Module AcadObjektuValdymas
             Dim blkref As BlockReference = acTrans.GetObject(oid, OpenMode.ForRead)
             Dim atrcol As AttributeCollection = blkref.AttributeCollection
             Dim atrvar As ObjectId
+            Dim rastas As ObjectId = ObjectId.Null
             Dim atrref As AttributeReference
             For Each atrvar In atrcol
                 atrref = acTrans.GetObject(atrvar, OpenMode.ForRead)
                 If atrref.Tag = vardas Then
+                    rastas = atrvar
                     Exit For
                 End If
             Next
 
             acTrans.Commit()
-            Return atrvar
+            Return rastas
         End Using
     End Function
 

@@ -310,14 +310,17 @@ Public Class myCommands
                             Dim r_num As DataSet1.CP_NumericRow = P_numeric.NewCP_NumericRow
                             Dim r_str As DataSet1.CP_StringRow = P_string.NewCP_StringRow
                             Dim acBlkRef = DirectCast(acTrans.GetObject(acSSObj.ObjectId, OpenMode.ForRead), BlockReference)
-                            Dim acAttRef = DirectCast(acTrans.GetObject(blkrefattr(acBlkRef.ObjectId, "NR"), OpenMode.ForRead), AttributeReference)
+                            Dim nrId As ObjectId = blkrefattr(acBlkRef.ObjectId, "NR")
+                            Dim acAttRef = DirectCast(If(nrId.IsNull, Nothing, acTrans.GetObject(nrId, OpenMode.ForRead)), AttributeReference)
                             If Not IsNothing(acAttRef) Then
                                 Dim aa = acAttRef.TextString
                                 ' Numeric IDs go to a separate table so they sort as numbers (2
                                 ' before 10). Text IDs sort as strings. Every export writes all
-                                ' numeric points before all text ones.
-                                If IsNumeric(aa) Then
-                                    r_num.NR = CInt(aa)
+                                ' numeric points before all text ones. "05", "1.5" and IDs past the
+                                ' Integer range stay text, as typed.
+                                Dim numeris As Integer
+                                If Integer.TryParse(aa, numeris) AndAlso numeris.ToString = aa Then
+                                    r_num.NR = numeris
                                     r_num.X = acBlkRef.Position.X
                                     r_num.Y = acBlkRef.Position.Y
                                     r_num.Z = acBlkRef.Position.Z
@@ -346,7 +349,9 @@ Public Class myCommands
                             pIntOpts.AllowNone = False
                             pIntOpts.AllowNegative = False
                             pIntOpts.AllowZero = True
-                            Dim digits As Integer = acDoc.Editor.GetInteger(pIntOpts).Value
+                            Dim pDigitsRes As PromptIntegerResult = acDoc.Editor.GetInteger(pIntOpts)
+                            If pDigitsRes.Status <> PromptStatus.OK Then Exit Sub
+                            Dim digits As Integer = pDigitsRes.Value
                             Dim pKeywordOpts As PromptKeywordOptions = New PromptKeywordOptions("")
                             pKeywordOpts.Message = vbLf & "Type of file:"
                             pKeywordOpts.Keywords.Add("Gsi16")
@@ -356,7 +361,7 @@ Public Class myCommands
                             If pKeywordRes.Status = PromptStatus.OK Then
                                 Select Case pKeywordRes.StringResult
                                     Case "Gsi16"
-                                        Dim fd As SaveFileDialog = New SaveFileDialog("Save GSI16", "\GSI16_" & DateTime.Today.ToShortDateString, "gsi", "StakeOut", SaveFileDialog.SaveFileDialogFlags.AllowAnyExtension)
+                                        Dim fd As SaveFileDialog = New SaveFileDialog("Save GSI16", "\GSI16_" & DateTime.Today.ToString("yyyy-MM-dd"), "gsi", "StakeOut", SaveFileDialog.SaveFileDialogFlags.AllowAnyExtension)
                                         Dim result As System.Windows.Forms.DialogResult = fd.ShowDialog()
                                         If result = System.Windows.Forms.DialogResult.OK Then
                                             Dim fd_path As String = fd.Filename
@@ -378,7 +383,7 @@ Public Class myCommands
                                                 ' by 1000, so GSI holds thousandths of a drawing
                                                 ' unit. 123.456 with 2 digits becomes 123.46, then
                                                 ' 123460.
-                                                gsi = gsi & "*11....+" & gsi16_format(dbNum(i).Item(1).ToString) & " 81...0+" & gsi16_format(ry_x * 1000) & " 82...0+" & gsi16_format(ry_y * 1000) & " 83...0+" & gsi16_format(Math.Round(dbNum(i).Item(4), digits) * 1000) & vbNewLine
+                                                gsi = gsi & "*11...." & gsi16_format(dbNum(i).Item(1).ToString) & " 81...0" & gsi16_format(ry_x * 1000) & " 82...0" & gsi16_format(ry_y * 1000) & " 83...0" & gsi16_format(Math.Round(dbNum(i).Item(4), digits) * 1000) & vbNewLine
                                             Next
                                             For i = 0 To (dbstr.Length - 1)
                                                 If Gsi16SwapXY = True Then
@@ -388,12 +393,12 @@ Public Class myCommands
                                                     ry_x = Math.Round(dbstr(i).Item(2), digits)
                                                     ry_y = Math.Round(dbstr(i).Item(3), digits)
                                                 End If
-                                                gsi = gsi & "*11....+" & gsi16_format(dbstr(i).Item(1).ToString) & " 81...0+" & gsi16_format(ry_x * 1000) & " 82...0+" & gsi16_format(ry_y * 1000) & " 83...0+" & gsi16_format(Math.Round(dbstr(i).Item(4), digits) * 1000) & vbNewLine
+                                                gsi = gsi & "*11...." & gsi16_format(dbstr(i).Item(1).ToString) & " 81...0" & gsi16_format(ry_x * 1000) & " 82...0" & gsi16_format(ry_y * 1000) & " 83...0" & gsi16_format(Math.Round(dbstr(i).Item(4), digits) * 1000) & vbNewLine
                                             Next
                                             My.Computer.FileSystem.WriteAllText(fd_path, gsi, False)
                                         End If
                                     Case "Txt"
-                                        Dim fd As SaveFileDialog = New SaveFileDialog("Save XYZ", "\XYZ_" & DateTime.Today.ToShortDateString, "txt", "StakeOut", SaveFileDialog.SaveFileDialogFlags.AllowAnyExtension)
+                                        Dim fd As SaveFileDialog = New SaveFileDialog("Save XYZ", "\XYZ_" & DateTime.Today.ToString("yyyy-MM-dd"), "txt", "StakeOut", SaveFileDialog.SaveFileDialogFlags.AllowAnyExtension)
                                         Dim result As System.Windows.Forms.DialogResult = fd.ShowDialog()
                                         If result = System.Windows.Forms.DialogResult.OK Then
                                             Dim fd_path As String = fd.Filename
@@ -413,21 +418,21 @@ Public Class myCommands
                                                             End If
                                                         Case "X"
                                                             If o < 3 Then
-                                                                ftxt = ftxt & Math.Round(dbNum(i).Item(2), digits).ToString & Delimiter
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbNum(i).Item(2), digits), Globalization.CultureInfo.InvariantCulture) & Delimiter
                                                             Else
-                                                                ftxt = ftxt & Math.Round(dbNum(i).Item(2), digits).ToString & vbNewLine
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbNum(i).Item(2), digits), Globalization.CultureInfo.InvariantCulture) & vbNewLine
                                                             End If
                                                         Case "Y"
                                                             If o < 3 Then
-                                                                ftxt = ftxt & Math.Round(dbNum(i).Item(3), digits).ToString & Delimiter
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbNum(i).Item(3), digits), Globalization.CultureInfo.InvariantCulture) & Delimiter
                                                             Else
-                                                                ftxt = ftxt & Math.Round(dbNum(i).Item(3), digits).ToString & vbNewLine
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbNum(i).Item(3), digits), Globalization.CultureInfo.InvariantCulture) & vbNewLine
                                                             End If
                                                         Case "Z"
                                                             If o < 3 Then
-                                                                ftxt = ftxt & Math.Round(dbNum(i).Item(4), digits).ToString & Delimiter
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbNum(i).Item(4), digits), Globalization.CultureInfo.InvariantCulture) & Delimiter
                                                             Else
-                                                                ftxt = ftxt & Math.Round(dbNum(i).Item(4), digits).ToString & vbNewLine
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbNum(i).Item(4), digits), Globalization.CultureInfo.InvariantCulture) & vbNewLine
                                                             End If
                                                     End Select
                                                 Next
@@ -443,21 +448,21 @@ Public Class myCommands
                                                             End If
                                                         Case "X"
                                                             If o < 3 Then
-                                                                ftxt = ftxt & Math.Round(dbstr(i).Item(2), digits).ToString & Delimiter
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbstr(i).Item(2), digits), Globalization.CultureInfo.InvariantCulture) & Delimiter
                                                             Else
-                                                                ftxt = ftxt & Math.Round(dbstr(i).Item(2), digits).ToString & vbNewLine
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbstr(i).Item(2), digits), Globalization.CultureInfo.InvariantCulture) & vbNewLine
                                                             End If
                                                         Case "Y"
                                                             If o < 3 Then
-                                                                ftxt = ftxt & Math.Round(dbstr(i).Item(3), digits).ToString & Delimiter
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbstr(i).Item(3), digits), Globalization.CultureInfo.InvariantCulture) & Delimiter
                                                             Else
-                                                                ftxt = ftxt & Math.Round(dbstr(i).Item(3), digits).ToString & vbNewLine
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbstr(i).Item(3), digits), Globalization.CultureInfo.InvariantCulture) & vbNewLine
                                                             End If
                                                         Case "Z"
                                                             If o < 3 Then
-                                                                ftxt = ftxt & Math.Round(dbstr(i).Item(4), digits).ToString & Delimiter
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbstr(i).Item(4), digits), Globalization.CultureInfo.InvariantCulture) & Delimiter
                                                             Else
-                                                                ftxt = ftxt & Math.Round(dbstr(i).Item(4), digits).ToString & vbNewLine
+                                                                ftxt = ftxt & Convert.ToString(Math.Round(dbstr(i).Item(4), digits), Globalization.CultureInfo.InvariantCulture) & vbNewLine
                                                             End If
                                                     End Select
                                                 Next
@@ -471,13 +476,15 @@ Public Class myCommands
                             Dim acPntRes As PromptPointResult = ed.GetPoint(acPntOpts)
                             If acPntRes.Status = PromptStatus.OK Then
                                 ' pIntOpts is reused, and AllowZero is still True from the digits
-                                ' prompt. A 0 entered here falls back to one row per point at the
-                                ' next line.
+                                ' prompt. A 0 entered here falls back to one row per point below,
+                                ' and Esc ends the command with no table.
                                 pIntOpts.DefaultValue = countall
                                 pIntOpts.AllowNone = False
                                 pIntOpts.AllowNegative = False
                                 pIntOpts.Message = vbLf & "Number of rows in the table"
-                                Dim rows As Integer = acDoc.Editor.GetInteger(pIntOpts).Value
+                                Dim pRowsRes As PromptIntegerResult = acDoc.Editor.GetInteger(pIntOpts)
+                                If pRowsRes.Status <> PromptStatus.OK Then Exit Sub
+                                Dim rows As Integer = pRowsRes.Value
                                 If rows < 1 Then rows = countall
                                 Dim acBlkTblRec As BlockTableRecord = acTrans.GetObject(acCurDb.CurrentSpaceId, OpenMode.ForWrite)
                                 Dim acTable As Table = New Table()

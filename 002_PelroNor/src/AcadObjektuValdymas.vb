@@ -180,12 +180,11 @@ Module AcadObjektuValdymas
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             Dim ar = CType(tr.GetObject(oid, OpenMode.ForRead), BlockReference)
             Dim attcol As AttributeCollection = ar.AttributeCollection
-            ' Each attribute id is stored before its tag is tested, so with no matching tag the
-            ' last attribute's id is returned, and with no attributes ObjectId.Null.
+            ' With no matching tag, or no attributes, ObjectId.Null is returned.
             For Each objid As ObjectId In attcol
-                blkrefattr = objid
-                Dim attref As AttributeReference = tr.GetObject(blkrefattr, OpenMode.ForRead)
+                Dim attref As AttributeReference = tr.GetObject(objid, OpenMode.ForRead)
                 If attref.Tag = vardas Then
+                    blkrefattr = objid
                     Exit For
                 End If
             Next
@@ -224,7 +223,8 @@ Module AcadObjektuValdymas
                         If Not IsDBNull(ste) Then
                             Dim br As BlockReference = tr.GetObject(ste.ObjectId, OpenMode.ForRead)
                             If Not IsDBNull(br) Then
-                                Dim ar As AttributeReference = tr.GetObject(blkrefattr(br.ObjectId, atrtag), OpenMode.ForRead)
+                                Dim atrId As ObjectId = blkrefattr(br.ObjectId, atrtag)
+                                Dim ar As AttributeReference = If(atrId.IsNull, Nothing, tr.GetObject(atrId, OpenMode.ForRead))
                                 If Not IsNothing(ar) Then
                                     ' The array grows by one for each attribute read, keeping the
                                     ' order of the selection.
@@ -259,10 +259,11 @@ Module AcadObjektuValdymas
                     If Not IsDBNull(ste) Then
                         Dim br As BlockReference = tr.GetObject(ste.ObjectId, OpenMode.ForRead)
                         If Not IsDBNull(br) Then
-                            Dim ar As AttributeReference = tr.GetObject(blkrefattr(br.ObjectId, atrtag), OpenMode.ForRead)
+                            Dim atrId As ObjectId = blkrefattr(br.ObjectId, atrtag)
+                            Dim ar As AttributeReference = If(atrId.IsNull, Nothing, tr.GetObject(atrId, OpenMode.ForRead))
                             ' The loop does not stop at a match, so when several blocks share the
                             ' value the last one found is returned.
-                            If Not IsNothing(ar) And ar.TextString = atrvalue Then
+                            If Not IsNothing(ar) AndAlso ar.TextString = atrvalue Then
                                 get_blkref = br.ObjectId
                             End If
                         End If

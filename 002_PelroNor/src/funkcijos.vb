@@ -22,8 +22,17 @@ Module funkcijos
         Return sarr
     End Function
 
+    ''' <summary>
+    ''' The sign and 16 characters of a GSI16 word's value, padded with leading zeros: "-123460"
+    ''' gives "-0000000000123460" and "B1" gives "+00000000000000B1".
+    ''' </summary>
     Public Function gsi16_format(ByVal s As String) As String
         Dim s1 As String
+        Dim zenklas As String = "+"
+        If s.StartsWith("-") Then
+            zenklas = "-"
+            s = s.Substring(1)
+        End If
         ''************   papildomi nuliai suformuojami 16 skaiciu ilgio formata GSI16  
         Dim nuliai As String = ""
         Dim u As Integer = Len(s)
@@ -32,7 +41,7 @@ Module funkcijos
                 nuliai = nuliai + "0"
             Next
         End If
-        s1 = nuliai + s
+        s1 = zenklas + nuliai + s
         Return s1
     End Function
 End Module

@@ -358,14 +358,16 @@ Public Sub CPout()
                             Dim row As DataSet1.CP_NumericRow = CPNumTbl.NewCP_NumericRow
                             Dim rowStr As DataSet1.CP_StringRow = CPStrTbl.NewCP_StringRow
                             Dim bref As BlockReference = tr.GetObject(selObj.ObjectId, OpenMode.ForRead)
-                            Dim attno As AttributeReference = tr.GetObject(blkrefattr(DirectCast(bref, DBObject).ObjectId, "NR"), OpenMode.ForRead)
+                            Dim nrId As ObjectId = blkrefattr(DirectCast(bref, DBObject).ObjectId, "NR")
+                            Dim attno As AttributeReference = If(nrId.IsNull, Nothing, tr.GetObject(nrId, OpenMode.ForRead))
                             If Not IsNothing(attno) Then 'checks if point number exists
                                 Dim TxtSTR As String = DirectCast(attno, DBText).TextString
                                 ' Numeric IDs go to a table with a numeric NR, so they sort 2
                                 ' before 10. All other IDs sort as text and always come after the
-                                ' numeric ones. "5" and "05" both become 5.
-                                If IsNumeric(TxtSTR) Then 'if number add to numericTable
-                                    row.NR = CInt(TxtSTR)
+                                ' numeric ones. "05", "1.5" and IDs past the Integer range stay text.
+                                Dim numeris As Integer
+                                If Integer.TryParse(TxtSTR, numeris) AndAlso numeris.ToString = TxtSTR Then 'if number add to numericTable
+                                    row.NR = numeris
                                     row.X = bref.Position.X
                                     row.Y = bref.Position.Y
                                     row.Z = bref.Position.Z
@@ -398,6 +400,7 @@ Public Sub CPout()
                             numOpt.AllowNegative = False
                             numOpt.AllowZero = True
                             Dim ctMargiai As PromptIntegerResult = doc.Editor.GetInteger(numOpt)
+                            If ctMargiai.Status <> PromptStatus.OK Then Exit Sub
                             ' Math.Round accepts 0 to 15 digits. A larger value throws inside the
                             ' export, and the catch at the end reports it.
                             margiai = ctMargiai.Value
@@ -412,7 +415,7 @@ Public Sub CPout()
                             If CRsel.Status = PromptStatus.OK Then
                                 Dim CRstr1 As String = CRsel.StringResult
                                 If CRstr1 = "Gsi16" Then
-                                    Dim SGsi16 As String = "\GSI16_" + System.DateTime.Today.ToShortDateString
+                                    Dim SGsi16 As String = "\GSI16_" + System.DateTime.Today.ToString("yyyy-MM-dd")
                                     Dim gsi16Save As SaveFileDialog = New SaveFileDialog("Save GSI16", SGsi16, "gsi", "StakeOut", SaveFileDialog.SaveFileDialogFlags.AllowAnyExtension)
                                     If gsi16Save.ShowDialog() = DialogResult.OK Then
                                         Dim gsi16pth As String = gsi16Save.Filename
@@ -432,10 +435,10 @@ Public Sub CPout()
                                             ' Coordinates are rounded first and then converted to
                                             ' millimetres. X 1234.567 at 2 digits becomes 1234.57
                                             ' and is passed as "1234570".
-                                            gsi16 += "*11....+" + gsi16_format(foundRowsN(i)(1).ToString) +
-                                            " 81...0+" + gsi16_format(CStr(Xtmp * 1000)) +
-                                            " 82...0+" + gsi16_format(CStr(Ytmp * 1000)) +
-                                            " 83...0+" + gsi16_format(CStr(Math.Round(foundRowsN(i)(4), margiai) * 1000)) + vbNewLine
+                                            gsi16 += "*11...." + gsi16_format(foundRowsN(i)(1).ToString) +
+                                            " 81...0" + gsi16_format(CStr(Xtmp * 1000)) +
+                                            " 82...0" + gsi16_format(CStr(Ytmp * 1000)) +
+                                            " 83...0" + gsi16_format(CStr(Math.Round(foundRowsN(i)(4), margiai) * 1000)) + vbNewLine
                                         Next i
                                         ' Text IDs are appended after the numeric ones in the same
                                         ' word layout.
@@ -449,16 +452,16 @@ Public Sub CPout()
                                                 Xtmp = Math.Round(foundRowsS(i)(2), margiai)
                                                 Ytmp = Math.Round(foundRowsS(i)(3), margiai)
                                             End If
-                                            gsi16 += "*11....+" + gsi16_format(foundRowsS(i)(1).ToString) +
-                                            " 81...0+" + gsi16_format(CStr(Xtmp * 1000)) +
-                                            " 82...0+" + gsi16_format(CStr(Ytmp * 1000)) +
-                                            " 83...0+" + gsi16_format(CStr(Math.Round(foundRowsS(i)(4), margiai) * 1000)) + vbNewLine
+                                            gsi16 += "*11...." + gsi16_format(foundRowsS(i)(1).ToString) +
+                                            " 81...0" + gsi16_format(CStr(Xtmp * 1000)) +
+                                            " 82...0" + gsi16_format(CStr(Ytmp * 1000)) +
+                                            " 83...0" + gsi16_format(CStr(Math.Round(foundRowsS(i)(4), margiai) * 1000)) + vbNewLine
                                         Next i
                                         ' False overwrites any existing file.
                                         My.Computer.FileSystem.WriteAllText(gsi16pth, gsi16, False) 'writes text to file 
                                     End If
                                 ElseIf CRstr1 = "Txt" Then
-                                    Dim STxt As String = "\XYZ_" + System.DateTime.Today.ToShortDateString
+                                    Dim STxt As String = "\XYZ_" + System.DateTime.Today.ToString("yyyy-MM-dd")
                                     Dim txtSave As SaveFileDialog = New SaveFileDialog("Save XYZ", STxt, "txt", "StakeOut", SaveFileDialog.SaveFileDialogFlags.AllowAnyExtension)
                                     If txtSave.ShowDialog() = DialogResult.OK Then
                                         Dim txtpath As String = txtSave.Filename
@@ -479,24 +482,24 @@ Public Sub CPout()
                                                         End If
                                                     Case "X"
                                                         If c < 3 Then
-                                                            ' Math.Round(...).ToString drops trailing zeros and
-                                                            ' uses the current culture, so 3000.004 at 2 digits
-                                                            ' is written as "3000". The table shows "3000.00".
-                                                            s = s + Math.Round(foundRowsN(i)(2), margiai).ToString + Delimiter
+                                                            ' The rounded value drops trailing zeros, so 3000.004
+                                                            ' at 2 digits is written as "3000". The table shows
+                                                            ' "3000.00". The decimal sign is always a point.
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(2), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Math.Round(foundRowsN(i)(2), margiai).ToString + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(2), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                     Case "Y"
                                                         If c < 3 Then
-                                                            s = s + Math.Round(foundRowsN(i)(3), margiai).ToString + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(3), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Math.Round(foundRowsN(i)(3), margiai).ToString + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(3), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                     Case "Z"
                                                         If c < 3 Then
-                                                            s = s + Math.Round(foundRowsN(i)(4), margiai).ToString + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(4), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Math.Round(foundRowsN(i)(4), margiai).ToString + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(4), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                 End Select
                                             Next
@@ -512,21 +515,21 @@ Public Sub CPout()
                                                         End If
                                                     Case "X"
                                                         If c < 3 Then
-                                                            s = s + Math.Round(foundRowsS(i)(2), margiai).ToString + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(2), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Math.Round(foundRowsS(i)(2), margiai).ToString + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(2), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                     Case "Y"
                                                         If c < 3 Then
-                                                            s = s + Math.Round(foundRowsS(i)(3), margiai).ToString + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(3), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Math.Round(foundRowsS(i)(3), margiai).ToString + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(3), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                     Case "Z"
                                                         If c < 3 Then
-                                                            s = s + Math.Round(foundRowsS(i)(4), margiai).ToString + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(4), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Math.Round(foundRowsS(i)(4), margiai).ToString + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(4), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                 End Select
                                             Next
@@ -551,6 +554,7 @@ Public Sub CPout()
                                 numOpt.AllowNegative = False
                                 numOpt.Message = vbLf + "Number of rows in the table"
                                 Dim ctEiluciuSk As PromptIntegerResult = doc.Editor.GetInteger(numOpt)
+                                If ctEiluciuSk.Status <> PromptStatus.OK Then Exit Sub
                                 Dim rowCount As Integer = ctEiluciuSk.Value
                                 If rowCount < 1 Then rowCount = pcount
 
