@@ -298,10 +298,9 @@ Module AcadObjektuValdymas
 
             'create filter for selection
             Dim arr(1) As TypedValue
-            ' DXF group 2 is the block name and 8 is the layer. Both entries must match, because a
-            ' filter without operators ANDs its entries.
-            arr.SetValue(New TypedValue(2, blkname), 0)
-            arr.SetValue(New TypedValue(8, layname), 1)
+            ' Both entries must match, because a filter without operators ANDs its entries.
+            arr.SetValue(New TypedValue(DxfCode.BlockName, blkname), 0)
+            arr.SetValue(New TypedValue(DxfCode.LayerName, layname), 1)
             Dim filtras As SelectionFilter
             filtras = New SelectionFilter(arr)
 

@@ -53,8 +53,7 @@ Module AcadObjektuValdymas
     End Sub
     Public Sub Braizymo_Nust()
         Dim db As Database = Application.DocumentManager.MdiActiveDocument.Database
-        ' -3 is the API's default lineweight value.
-        SetLayerCurrent(myCommands.SluoksnioVardas, 7, "Continuous", -3)
+        SetLayerCurrent(myCommands.SluoksnioVardas, 7, "Continuous", LineWeight.ByLineWeightDefault)
         SetLinetypeCurrent("ByLayer")
         db.Celweight = Teigha.DatabaseServices.LineWeight.ByLayer
         ' ACI 256 means ByLayer, so new objects take color, linetype and lineweight from the layer
