@@ -36,7 +36,7 @@ Module AcadObjektuValdymas
                     Autodesk.AutoCAD.Colors.ColorMethod.ByAci, Lc)
                 ' Llw must be a LineWeight value, in hundredths of a millimetre (25 is 0.25 mm),
                 ' or one of the By* values.
-                acLyrTblRec.LineWeight = CType(Llw, LineWeight)
+                acLyrTblRec.LineWeight = Llw
                 'Add a name
                 acLyrTblRec.Name = okNewLayer
                 ' Add the new layer to layer table  

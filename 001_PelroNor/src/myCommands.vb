@@ -309,9 +309,9 @@ Public Class myCommands
                         For Each acSSObj As SelectedObject In acSSet
                             Dim r_num As DataSet1.CP_NumericRow = P_numeric.NewCP_NumericRow
                             Dim r_str As DataSet1.CP_StringRow = P_string.NewCP_StringRow
-                            Dim acBlkRef = DirectCast(acTrans.GetObject(acSSObj.ObjectId, OpenMode.ForRead), BlockReference)
+                            Dim acBlkRef As BlockReference = acTrans.GetObject(acSSObj.ObjectId, OpenMode.ForRead)
                             Dim nrId As ObjectId = blkrefattr(acBlkRef.ObjectId, "NR")
-                            Dim acAttRef = DirectCast(If(nrId.IsNull, Nothing, acTrans.GetObject(nrId, OpenMode.ForRead)), AttributeReference)
+                            Dim acAttRef As AttributeReference = If(nrId.IsNull, Nothing, acTrans.GetObject(nrId, OpenMode.ForRead))
                             If Not IsNothing(acAttRef) Then
                                 Dim aa = acAttRef.TextString
                                 ' Numeric IDs go to a separate table so they sort as numbers (2

@@ -128,7 +128,7 @@ Module AcadObjektuValdymas
             ' creation branch. An existing style is reused unchanged, so the settings below apply
             ' only when it is first made.
             Try
-                tblStyle = CType(tr.GetObject(tblStyleDict.GetAt(TabStName), OpenMode.ForWrite), TableStyle)
+                tblStyle = tr.GetObject(tblStyleDict.GetAt(TabStName), OpenMode.ForWrite)
             Catch
                 tblStyle = New TableStyle
                 ' Each cell style name is paired with its RowType below; both must be set for
@@ -177,8 +177,8 @@ Module AcadObjektuValdymas
         Dim db As Database = Application.DocumentManager.MdiActiveDocument.Database
         blkrefattr = Nothing
         Using tr As Transaction = db.TransactionManager.StartTransaction()
-            Dim ar = CType(tr.GetObject(oid, OpenMode.ForRead), BlockReference)
-            Dim attcol As AttributeCollection = ar.AttributeCollection
+            Dim br As BlockReference = tr.GetObject(oid, OpenMode.ForRead)
+            Dim attcol As AttributeCollection = br.AttributeCollection
             ' With no matching tag, or no attributes, ObjectId.Null is returned.
             For Each objid As ObjectId In attcol
                 Dim attref As AttributeReference = tr.GetObject(objid, OpenMode.ForRead)
@@ -318,7 +318,7 @@ Module AcadObjektuValdymas
                 For Each objId In block
                     ent = tr.GetObject(objId, OpenMode.ForRead, False)
                     If TypeOf ent Is AttributeDefinition Then
-                        attDef = CType(ent, AttributeDefinition)
+                        attDef = ent
                         Dim attReference As AttributeReference = New AttributeReference()
                         ' BlockTransform already carries this reference's position and scale, so
                         ' each attribute is placed and sized to match the insert; both must be set

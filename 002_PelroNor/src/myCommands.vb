@@ -358,10 +358,10 @@ Public Sub CPout()
                             Dim row As DataSet1.CP_NumericRow = CPNumTbl.NewCP_NumericRow
                             Dim rowStr As DataSet1.CP_StringRow = CPStrTbl.NewCP_StringRow
                             Dim bref As BlockReference = tr.GetObject(selObj.ObjectId, OpenMode.ForRead)
-                            Dim nrId As ObjectId = blkrefattr(DirectCast(bref, DBObject).ObjectId, "NR")
+                            Dim nrId As ObjectId = blkrefattr(bref.ObjectId, "NR")
                             Dim attno As AttributeReference = If(nrId.IsNull, Nothing, tr.GetObject(nrId, OpenMode.ForRead))
                             If Not IsNothing(attno) Then 'checks if point number exists
-                                Dim TxtSTR As String = DirectCast(attno, DBText).TextString
+                                Dim TxtSTR As String = attno.TextString
                                 ' Numeric IDs go to a table with a numeric NR, so they sort 2
                                 ' before 10. All other IDs sort as text and always come after the
                                 ' numeric ones. "05", "1.5" and IDs past the Integer range stay text.
