@@ -22,12 +22,11 @@ Module AcadObjektuValdymas
             Dim acLyrTbl As LayerTable
             Dim acLinTypTbl As LinetypeTable
             Dim acLyrTblRec As LayerTableRecord
-            Dim okNewLayer As String = Ln
 
             acLyrTbl = acTrans.GetObject(acCurDb.LayerTableId, OpenMode.ForRead)
             acLinTypTbl = acTrans.GetObject(acCurDb.LinetypeTableId, OpenMode.ForRead)
 
-            If Not acLyrTbl.Has(okNewLayer) Then
+            If Not acLyrTbl.Has(Ln) Then
                 'Add Layer
                 acLyrTblRec = New LayerTableRecord
                 'Add color and linetype to it
@@ -38,7 +37,7 @@ Module AcadObjektuValdymas
                 ' or one of the By* values.
                 acLyrTblRec.LineWeight = Llw
                 'Add a name
-                acLyrTblRec.Name = okNewLayer
+                acLyrTblRec.Name = Ln
                 ' Add the new layer to layer table  
                 Try
                     ' If loading the linetype fails, the error is swallowed and the layer keeps
@@ -57,7 +56,7 @@ Module AcadObjektuValdymas
             End If
 
             ' Make new layer active
-            acCurDb.Clayer = acLyrTbl(okNewLayer)
+            acCurDb.Clayer = acLyrTbl(Ln)
             ' Commit changes
             acTrans.Commit()
         End Using

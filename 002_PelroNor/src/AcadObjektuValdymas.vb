@@ -8,14 +8,13 @@ Module AcadObjektuValdymas
     Sub SetLayerCurrent(ByVal Ln As String, ByVal Lc As Integer, ByVal Llt As String, ByVal Llw As Integer)
         Dim db As Database = Application.DocumentManager.MdiActiveDocument.Database
         Using lokTrans As Transaction = db.TransactionManager.StartTransaction
-            Dim st As String = Ln
             Dim lt As LayerTable = lokTrans.GetObject(db.LayerTableId, OpenMode.ForRead)
             Dim lt1 As LinetypeTable = lokTrans.GetObject(db.LinetypeTableId, OpenMode.ForRead)
-            If Not lt.Has(st) Then
+            If Not lt.Has(Ln) Then
                 Dim ltr As New LayerTableRecord
                 ltr.Color = Teigha.Colors.Color.FromColorIndex(ColorMethod.ByAci, Lc)
                 ltr.LineWeight = Llw
-                ltr.Name = st
+                ltr.Name = Ln
                 ' A linetype that cannot be loaded or looked up is ignored, so the layer is still
                 ' created, just without that linetype assigned.
                 Try
@@ -31,7 +30,7 @@ Module AcadObjektuValdymas
             End If
             ' An existing layer is made current as it is; its color, linetype and lineweight are
             ' not changed.
-            db.Clayer = lt.Item(st)
+            db.Clayer = lt.Item(Ln)
             lokTrans.Commit()
         End Using
     End Sub

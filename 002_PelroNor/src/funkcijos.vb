@@ -2,7 +2,7 @@ Module funkcijos
     Public Function txt_arr(ByVal t As String, ByVal sk As String) As Array
         Dim m As String
 
-        Dim p As Integer, k As Integer
+        Dim p As Integer
         Dim sarr() As String = {}
 
         p = InStr(1, t, sk, vbTextCompare)
@@ -27,7 +27,6 @@ Module funkcijos
     ''' gives "-0000000000123460" and "B1" gives "+00000000000000B1".
     ''' </summary>
     Public Function gsi16_format(ByVal s As String) As String
-        Dim s1 As String
         Dim zenklas As String = "+"
         If s.StartsWith("-") Then
             zenklas = "-"
@@ -41,7 +40,6 @@ Module funkcijos
                 nuliai = nuliai + "0"
             Next
         End If
-        s1 = zenklas + nuliai + s
-        Return s1
+        Return zenklas + nuliai + s
     End Function
 End Module
