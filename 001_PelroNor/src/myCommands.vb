@@ -313,20 +313,20 @@ Public Class myCommands
                             Dim nrId As ObjectId = blkrefattr(acBlkRef.ObjectId, "NR")
                             Dim acAttRef As AttributeReference = If(nrId.IsNull, Nothing, acTrans.GetObject(nrId, OpenMode.ForRead))
                             If Not IsNothing(acAttRef) Then
-                                Dim aa = acAttRef.TextString
+                                Dim nrText = acAttRef.TextString
                                 ' Numeric IDs go to a separate table so they sort as numbers (2
                                 ' before 10). Text IDs sort as strings. Every export writes all
                                 ' numeric points before all text ones. "05", "1.5" and IDs past the
                                 ' Integer range stay text, as typed.
                                 Dim numeris As Integer
-                                If Integer.TryParse(aa, numeris) AndAlso numeris.ToString = aa Then
+                                If Integer.TryParse(nrText, numeris) AndAlso numeris.ToString = nrText Then
                                     r_num.NR = numeris
                                     r_num.X = acBlkRef.Position.X
                                     r_num.Y = acBlkRef.Position.Y
                                     r_num.Z = acBlkRef.Position.Z
                                     P_numeric.AddCP_NumericRow(r_num)
                                 Else
-                                    r_str.NR = aa
+                                    r_str.NR = nrText
                                     r_str.X = acBlkRef.Position.X
                                     r_str.Y = acBlkRef.Position.Y
                                     r_str.Z = acBlkRef.Position.Z

@@ -8,9 +8,9 @@ Module AcadObjektuValdymas
     Sub SetLayerCurrent(ByVal Ln As String, ByVal Lc As Integer, ByVal Llt As String, ByVal Llw As Integer)
         Dim db As Database = Application.DocumentManager.MdiActiveDocument.Database
         Using lokTrans As Transaction = db.TransactionManager.StartTransaction
-            Dim lt As LayerTable = lokTrans.GetObject(db.LayerTableId, OpenMode.ForRead)
-            Dim lt1 As LinetypeTable = lokTrans.GetObject(db.LinetypeTableId, OpenMode.ForRead)
-            If Not lt.Has(Ln) Then
+            Dim layerTbl As LayerTable = lokTrans.GetObject(db.LayerTableId, OpenMode.ForRead)
+            Dim linetypeTbl As LinetypeTable = lokTrans.GetObject(db.LinetypeTableId, OpenMode.ForRead)
+            If Not layerTbl.Has(Ln) Then
                 Dim ltr As New LayerTableRecord
                 ltr.Color = Teigha.Colors.Color.FromColorIndex(ColorMethod.ByAci, Lc)
                 ltr.LineWeight = Llw
@@ -18,33 +18,33 @@ Module AcadObjektuValdymas
                 ' A linetype that cannot be loaded or looked up is ignored, so the layer is still
                 ' created, just without that linetype assigned.
                 Try
-                    If Not lt1.Has(Llt) Then
+                    If Not linetypeTbl.Has(Llt) Then
                         db.LoadLineTypeFile(Llt, "acad.lin")
                     End If
-                    ltr.LinetypeObjectId = lt1.Item(Llt)
+                    ltr.LinetypeObjectId = linetypeTbl.Item(Llt)
                 Catch
                 End Try
-                lt.UpgradeOpen()
-                lt.Add(ltr)
+                layerTbl.UpgradeOpen()
+                layerTbl.Add(ltr)
                 lokTrans.AddNewlyCreatedDBObject(ltr, True)
             End If
             ' An existing layer is made current as it is; its color, linetype and lineweight are
             ' not changed.
-            db.Clayer = lt.Item(Ln)
+            db.Clayer = layerTbl.Item(Ln)
             lokTrans.Commit()
         End Using
     End Sub
     Private Sub SetLinetypeCurrent(ByVal ltype As String)
         Dim db As Database = Application.DocumentManager.MdiActiveDocument.Database
         Using lokTrans As Transaction = db.TransactionManager.StartTransaction
-            Dim lt1 As LinetypeTable = lokTrans.GetObject(db.LinetypeTableId, OpenMode.ForRead)
+            Dim linetypeTbl As LinetypeTable = lokTrans.GetObject(db.LinetypeTableId, OpenMode.ForRead)
             Try
-                If Not lt1.Has(ltype) Then
+                If Not linetypeTbl.Has(ltype) Then
                     ' This loads from a different file than SetLayerCurrent. ByLayer always exists
                     ' in a drawing, so Braizymo_Nust never reaches the load.
                     db.LoadLineTypeFile(ltype, "zkada.lin")
                 End If
-                db.Celtype = lt1.Item(ltype)
+                db.Celtype = linetypeTbl.Item(ltype)
             Catch
             End Try
             lokTrans.Commit()

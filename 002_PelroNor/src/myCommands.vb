@@ -393,17 +393,17 @@ Public Sub CPout()
                             ed.WriteMessage(vbLf + "Found " + pcount.ToString + " points in layer '" + SluoksnioVardas + "'")
                             '---- export gsi16 format ----
                             ' User input digits after the decimal
-                            Dim margiai As Integer
+                            Dim digits As Integer
                             Dim numOpt As PromptIntegerOptions = New PromptIntegerOptions(vbLf + "Digits after the decimal point:")
                             numOpt.DefaultValue = 2
                             numOpt.AllowNone = False
                             numOpt.AllowNegative = False
                             numOpt.AllowZero = True
-                            Dim ctMargiai As PromptIntegerResult = doc.Editor.GetInteger(numOpt)
-                            If ctMargiai.Status <> PromptStatus.OK Then Exit Sub
+                            Dim ctDigits As PromptIntegerResult = doc.Editor.GetInteger(numOpt)
+                            If ctDigits.Status <> PromptStatus.OK Then Exit Sub
                             ' Math.Round accepts 0 to 15 digits. A larger value throws inside the
                             ' export, and the catch at the end reports it.
-                            margiai = ctMargiai.Value
+                            digits = ctDigits.Value
                             ' user chooses gsi16 or txt
                             Dim conrOpt4 As PromptKeywordOptions = New PromptKeywordOptions("")
                             conrOpt4.Message = vbLf + "Type of file:"
@@ -426,11 +426,11 @@ Public Sub CPout()
                                             ' With Gsi16SwapXY set, word 81 gets the drawing Y and
                                             ' word 82 the drawing X. Word 83 always gets Z.
                                             If Gsi16SwapXY Then
-                                                Xtmp = Math.Round(foundRowsN(i)(3), margiai)
-                                                Ytmp = Math.Round(foundRowsN(i)(2), margiai)
+                                                Xtmp = Math.Round(foundRowsN(i)(3), digits)
+                                                Ytmp = Math.Round(foundRowsN(i)(2), digits)
                                             Else
-                                                Xtmp = Math.Round(foundRowsN(i)(2), margiai)
-                                                Ytmp = Math.Round(foundRowsN(i)(3), margiai)
+                                                Xtmp = Math.Round(foundRowsN(i)(2), digits)
+                                                Ytmp = Math.Round(foundRowsN(i)(3), digits)
                                             End If
                                             ' Coordinates are rounded first and then converted to
                                             ' millimetres. X 1234.567 at 2 digits becomes 1234.57
@@ -438,7 +438,7 @@ Public Sub CPout()
                                             gsi16 += "*11...." + gsi16_format(foundRowsN(i)(1).ToString) +
                                             " 81...0" + gsi16_format(CStr(Xtmp * 1000)) +
                                             " 82...0" + gsi16_format(CStr(Ytmp * 1000)) +
-                                            " 83...0" + gsi16_format(CStr(Math.Round(foundRowsN(i)(4), margiai) * 1000)) + vbNewLine
+                                            " 83...0" + gsi16_format(CStr(Math.Round(foundRowsN(i)(4), digits) * 1000)) + vbNewLine
                                         Next i
                                         ' Text IDs are appended after the numeric ones in the same
                                         ' word layout.
@@ -446,16 +446,16 @@ Public Sub CPout()
                                             ' switch X with Y
                                             Dim Xtmp, Ytmp As Double
                                             If Gsi16SwapXY Then
-                                                Xtmp = Math.Round(foundRowsS(i)(3), margiai)
-                                                Ytmp = Math.Round(foundRowsS(i)(2), margiai)
+                                                Xtmp = Math.Round(foundRowsS(i)(3), digits)
+                                                Ytmp = Math.Round(foundRowsS(i)(2), digits)
                                             Else
-                                                Xtmp = Math.Round(foundRowsS(i)(2), margiai)
-                                                Ytmp = Math.Round(foundRowsS(i)(3), margiai)
+                                                Xtmp = Math.Round(foundRowsS(i)(2), digits)
+                                                Ytmp = Math.Round(foundRowsS(i)(3), digits)
                                             End If
                                             gsi16 += "*11...." + gsi16_format(foundRowsS(i)(1).ToString) +
                                             " 81...0" + gsi16_format(CStr(Xtmp * 1000)) +
                                             " 82...0" + gsi16_format(CStr(Ytmp * 1000)) +
-                                            " 83...0" + gsi16_format(CStr(Math.Round(foundRowsS(i)(4), margiai) * 1000)) + vbNewLine
+                                            " 83...0" + gsi16_format(CStr(Math.Round(foundRowsS(i)(4), digits) * 1000)) + vbNewLine
                                         Next i
                                         ' False overwrites any existing file.
                                         My.Computer.FileSystem.WriteAllText(gsi16pth, gsi16, False) 'writes text to file 
@@ -485,21 +485,21 @@ Public Sub CPout()
                                                             ' The rounded value drops trailing zeros, so 3000.004
                                                             ' at 2 digits is written as "3000". The table shows
                                                             ' "3000.00". The decimal sign is always a point.
-                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(2), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(2), digits), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(2), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(2), digits), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                     Case "Y"
                                                         If c < 3 Then
-                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(3), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(3), digits), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(3), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(3), digits), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                     Case "Z"
                                                         If c < 3 Then
-                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(4), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(4), digits), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(4), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsN(i)(4), digits), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                 End Select
                                             Next
@@ -515,21 +515,21 @@ Public Sub CPout()
                                                         End If
                                                     Case "X"
                                                         If c < 3 Then
-                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(2), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(2), digits), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(2), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(2), digits), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                     Case "Y"
                                                         If c < 3 Then
-                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(3), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(3), digits), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(3), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(3), digits), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                     Case "Z"
                                                         If c < 3 Then
-                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(4), margiai), Globalization.CultureInfo.InvariantCulture) + Delimiter
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(4), digits), Globalization.CultureInfo.InvariantCulture) + Delimiter
                                                         Else
-                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(4), margiai), Globalization.CultureInfo.InvariantCulture) + vbCrLf
+                                                            s = s + Convert.ToString(Math.Round(foundRowsS(i)(4), digits), Globalization.CultureInfo.InvariantCulture) + vbCrLf
                                                         End If
                                                 End Select
                                             Next
@@ -593,34 +593,34 @@ Public Sub CPout()
                                 Next
                                 ' ---- extends the table ---
                                 table.InsertRows(2, TblTextHeight * 2 * mast, rowCount) ' inserts rowCount rows
-                                Dim lastcolon As Integer = 4
+                                Dim lastColumn As Integer = 4
                                 ' Adds blocks of four columns until they hold every point. With
                                 ' pcount 25 and rowCount 10, capacity goes 10, 20, 30, giving
                                 ' three blocks and 12 columns.
-                                While (pcount > (rowCount * lastcolon / 4))
+                                While (pcount > (rowCount * lastColumn / 4))
                                     ' New columns copy the format of the last existing column.
                                     ' Their widths are reset per block below.
-                                    table.InsertColumnsAndInherit(lastcolon, lastcolon - 1, 4) 'COLUMNS in 1 step
+                                    table.InsertColumnsAndInherit(lastColumn, lastColumn - 1, 4) 'COLUMNS in 1 step
                                     For c = 0 To UBound(tblorder)
-                                        table.Cells(1, lastcolon + c).TextHeight = TblTextHeight * mast
+                                        table.Cells(1, lastColumn + c).TextHeight = TblTextHeight * mast
                                         Select Case tblorder(c)
                                             Case "ID"
-                                                table.Cells(1, lastcolon + c).TextString = IDheader
+                                                table.Cells(1, lastColumn + c).TextString = IDheader
                                             Case "X"
-                                                table.Cells(1, lastcolon + c).TextString = Xheader
+                                                table.Cells(1, lastColumn + c).TextString = Xheader
                                             Case "Y"
-                                                table.Cells(1, lastcolon + c).TextString = Yheader
+                                                table.Cells(1, lastColumn + c).TextString = Yheader
                                             Case "Z"
-                                                table.Cells(1, lastcolon + c).TextString = Zheader
+                                                table.Cells(1, lastColumn + c).TextString = Zheader
                                         End Select
                                     Next
-                                    table.Columns.Item(lastcolon + 0).Width = TblCol1w * mast
-                                    table.Columns.Item(lastcolon + 1).Width = TblCol2w * mast
-                                    table.Columns.Item(lastcolon + 2).Width = TblCol3w * mast
-                                    table.Columns.Item(lastcolon + 3).Width = TblCol4w * mast
+                                    table.Columns.Item(lastColumn + 0).Width = TblCol1w * mast
+                                    table.Columns.Item(lastColumn + 1).Width = TblCol2w * mast
+                                    table.Columns.Item(lastColumn + 2).Width = TblCol3w * mast
+                                    table.Columns.Item(lastColumn + 3).Width = TblCol4w * mast
                                     ' The next block starts at the current column count, which
                                     ' assumes each pass added exactly four columns.
-                                    lastcolon = table.Columns.Count 'actualizes the last used colon
+                                    lastColumn = table.Columns.Count 'actualizes the last used column
                                 End While
 
                                 ' ----writes the points to the table ----
@@ -643,14 +643,14 @@ Public Sub CPout()
                                                 Case "ID"
                                                     table.Cells(i + 2 + row, col + c).TextString = foundRowsN(i)(1).ToString 'NR
                                                 Case "X"
-                                                    ' FormatNumber keeps exactly margiai decimals, keeps
+                                                    ' FormatNumber keeps exactly digits decimals, keeps
                                                     ' a leading zero and turns off digit grouping. For
                                                     ' example, 3000.004 at 2 digits becomes "3000.00".
-                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsN(i)(2), margiai, TriState.True, TriState.UseDefault, TriState.False) 'X
+                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsN(i)(2), digits, TriState.True, TriState.UseDefault, TriState.False) 'X
                                                 Case "Y"
-                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsN(i)(3), margiai, TriState.True, TriState.UseDefault, TriState.False) 'Y
+                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsN(i)(3), digits, TriState.True, TriState.UseDefault, TriState.False) 'Y
                                                 Case "Z"
-                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsN(i)(4), margiai, TriState.True, TriState.UseDefault, TriState.False) 'Z
+                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsN(i)(4), digits, TriState.True, TriState.UseDefault, TriState.False) 'Z
                                             End Select
                                         Next
                                         ' Duplicates are found only between neighbours, which
@@ -673,11 +673,11 @@ Public Sub CPout()
                                                 Case "ID"
                                                     table.Cells(i + 2 + row, col + c).TextString = foundRowsS(i - idStCount)(1).ToString 'NR
                                                 Case "X"
-                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsS(i - idStCount)(2), margiai, TriState.True, TriState.UseDefault, TriState.False) 'X
+                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsS(i - idStCount)(2), digits, TriState.True, TriState.UseDefault, TriState.False) 'X
                                                 Case "Y"
-                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsS(i - idStCount)(3), margiai, TriState.True, TriState.UseDefault, TriState.False) 'Y
+                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsS(i - idStCount)(3), digits, TriState.True, TriState.UseDefault, TriState.False) 'Y
                                                 Case "Z"
-                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsS(i - idStCount)(4), margiai, TriState.True, TriState.UseDefault, TriState.False) 'Z
+                                                    table.Cells(i + 2 + row, col + c).TextString = FormatNumber(foundRowsS(i - idStCount)(4), digits, TriState.True, TriState.UseDefault, TriState.False) 'Z
                                             End Select
                                         Next
                                         ' The same neighbour check runs for text IDs. It never
