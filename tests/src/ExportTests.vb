@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>Job 5: the markers on the marker layer go to a GSI16 or text file and to a table.</summary>
+''' <summary>The markers on the marker layer go to a GSI16 or text file and to a table.</summary>
 Public Class ExportTests
     Private Const Point = "DRAVIRIO-COORDEX2_POINT"
     Private Const Export = "DRAVIRIO-COORDEX2_EX"

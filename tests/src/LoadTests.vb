@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Job 1: loading the plug-in starts or counts down the trial, and the check holds.</summary>
+''' <summary>Loading the plug-in starts or counts down the trial, and the check holds.</summary>
 Public Class LoadTests
     Private Const Point = "DRAVIRIO-COORDEX2_POINT"
 

@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Jobs 3 and 4: numbered markers at picked points and at polyline vertices.</summary>
+''' <summary>Numbered markers at picked points and at polyline vertices.</summary>
 Public Class PointTests
     Private Const Point = "DRAVIRIO-COORDEX2_POINT"
     Private Const Poly = "DRAVIRIO-COORDEX2_POLY"

@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>Jobs 2 and 6: the settings dialog, and the settings kept at unload.</summary>
+''' <summary>The settings dialog, and the settings kept at unload.</summary>
 Public Class SettingsTests
     <Fact>
     Public Sub OkIsUsedByNextCommandAndKeptAfterRestartCancelChangesNothing()
